@@ -1,0 +1,78 @@
+Imports System.Drawing
+Imports System.Drawing.Printing
+
+Public Class StampaTests
+    ''' <summary>Clicks "Stampa distinta": OK on the print dialog, the preview closed; returns the windows seen.</summary>
+    Private Shared Function StampaDistinta(messaggi As List(Of String)) As List(Of String)
+        Dim finestre As New List(Of String)
+        messaggi.AddRange(ConRisposte(Sub() Maschera().Button1.PerformClick(),
+                                      Sub(f)
+                                          finestre.Add(f.GetType().Name)
+                                          If f.GetType().Name = "DialogForm" Then
+                                              f.Controls.OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+                                          Else
+                                              f.Close()
+                                          End If
+                                      End Sub))
+        Return finestre
+    End Function
+
+    <Fact>
+    Public Sub Stampa_distinta_stampa_tutte_le_righe_generate()
+        Dim pdf = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim primi = If(Directory.Exists(pdf), Directory.GetFiles(pdf).Length, 0)
+        Condominio("ST1", "80012345678", IBAN)
+        Stampa(9401, New Object() {"ST1", "1040", 10D})
+        Genera(9401, True)
+        Dim messaggi As New List(Of String)
+        Assert.Equal({"DialogForm", "PrintPreviewDialog"}, StampaDistinta(messaggi))
+        Assert.Empty(messaggi)
+        SuUi(Sub()
+                 Assert.Equal(22, Global.F24.n_righe.Count)
+                 Assert.Equal(22, Maschera().g_righe_stampate)
+                 Assert.Equal(1, Maschera().g_pagine)
+             End Sub)
+        Dim limite = Now.AddSeconds(30)
+        While Not (Directory.Exists(pdf) AndAlso Directory.GetFiles(pdf).Length > primi) AndAlso Now < limite
+            Threading.Thread.Sleep(500)
+        End While
+        Assert.True(Directory.GetFiles(pdf).Length > primi)
+    End Sub
+
+    <Fact>
+    Public Sub Stampa_distinta_prima_di_generare_avvisa_e_non_apre_la_stampa()
+        SuUi(Sub() Global.F24.n_righe = Nothing)
+        Dim messaggi As New List(Of String)
+        Assert.Empty(StampaDistinta(messaggi))
+        Assert.Equal({"Bisogna prima generare i files .."}, messaggi)
+    End Sub
+
+    <Fact>
+    Public Sub Oltre_88_righe_la_seconda_pagina_riparte_dall_intestazione_e_ogni_stampa_dalla_prima_riga()
+        Condominio("ST1", "80012345678", IBAN)
+        Stampa(9402, New Object() {"ST1", "1040", 10D}, New Object() {"ST1", "1040", 11D}, New Object() {"ST1", "1040", 12D}, New Object() {"ST1", "1040", 13D}, New Object() {"ST1", "1040", 14D})
+        Genera(9402, True)
+        SuUi(Sub()
+                 Assert.Equal(102, Global.F24.n_righe.Count)
+                 Dim doc = Maschera().PrintDocument1
+                 Dim prima = doc.PrintController
+                 Try
+                     For volta = 1 To 2
+                         Dim anteprima As New PreviewPrintController
+                         doc.PrintController = anteprima
+                         doc.Print()
+                         Assert.Equal(102, Maschera().g_righe_stampate)
+                         Assert.Equal(2, Maschera().g_pagine)
+                         Dim pagine = anteprima.GetPreviewPageInfo().Select(Function(p) New Bitmap(p.Image)).ToArray()
+                         Assert.Equal(2, pagine.Length)
+                         ' The header's two lines, left of the page number, at the top margin (100 dpi): the same on both pages.
+                         Dim intestazione = Function(b As Bitmap) String.Concat(From y In Enumerable.Range(100, 50) From x In Enumerable.Range(100, 550) Select If(b.GetPixel(x, y).GetBrightness() < 0.5, "#", "."))
+                         Assert.Contains("#", intestazione(pagine(0)))
+                         Assert.Equal(intestazione(pagine(0)), intestazione(pagine(1)))
+                     Next
+                 Finally
+                     doc.PrintController = prima
+                 End Try
+             End Sub)
+    End Sub
+End Class
