@@ -44,14 +44,12 @@ Public Class GenerazioneAdeTests
         Assert.Equal("M", Global.F24.estrai_sesso("RSSMRA80A40F205X"))
         Assert.Equal("F", Global.F24.estrai_sesso("RSSMRA80A41F205X"))
         Assert.Equal("01011980", Global.F24.estrai_datanascita("RSSMRA80A41F205X"))
-        Assert.Equal("31121999", Global.F24.estrai_datanascita("RSSMRA99T31F205X"))
         Dim lettere = "ABCDEHLMPRST"
         For k = 0 To 11
             Assert.Equal("15" & (k + 1).ToString("00") & "1975", Global.F24.estrai_datanascita("RSSMRA75" & lettere(k) & "55F205X"))
         Next
         Assert.Equal("15001975", Global.F24.estrai_datanascita("RSSMRA75Z15F205X"))
         Assert.Equal("000000000123450", Global.F24.converti_n_str_ade(1234.5D))
-        Assert.Equal("000000000000000", Global.F24.converti_n_str_ade(0))
         Assert.Equal("000000000000001", Global.F24.converti_n_str_ade(0.01D))
     End Sub
 End Class

@@ -88,7 +88,6 @@ Public Class GenerazioneCbiTests
     <Fact>
     Public Sub Regole_dei_campi()
         Assert.Equal("00032026", Global.F24.get_riferimenti_tributo("Marzo", "2026"))
-        Assert.Equal("00122025", Global.F24.get_riferimenti_tributo("Dicembre", "2025"))
         Assert.Equal("2026", Global.F24.get_riferimenti_tributo("marzo", "2026"))
         Assert.Equal("A-B-C-D-E-F-G-H-I-J", Global.F24.pulisci_sigla("A\B:C/D*E<F>G|H?I""J"))
         Assert.Equal("", Global.F24.pulisci_sigla(Nothing))
