@@ -89,6 +89,11 @@ Module Aiuto
         Return messaggi
     End Function
 
+    ''' <summary>The button of a dialog's window with the given text.</summary>
+    Public Function Pulsante(f As Form, testo As String) As Button
+        Return f.Controls.OfType(Of Button)().Single(Function(b) b.Text = testo)
+    End Function
+
     ''' <summary>Runs sql on the E2000 database with its values bound to the ? placeholders.</summary>
     Public Sub Sql(testo As String, ParamArray valori As Object())
         Using cn As New OdbcConnection("Dsn=E2000;uid=;pwd=")

@@ -12,10 +12,6 @@ Public Class SceltaTests
         Return testo
     End Function
 
-    Private Shared Function Pulsante(f As Form, testo As String) As Button
-        Return f.Controls.OfType(Of Button)().Single(Function(b) b.Text = testo)
-    End Function
-
     <Fact>
     Public Sub Seleziona_Percorso_mette_nella_casella_la_cartella_scelta_e_Annulla_la_lascia()
         Dim scelta = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "Documenti")

@@ -9,7 +9,7 @@ Public Class StampaTests
                                       Sub(f)
                                           finestre.Add(f.GetType().Name)
                                           If f.GetType().Name = "DialogForm" Then
-                                              f.Controls.OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+                                              Pulsante(f, "OK").PerformClick()
                                           Else
                                               f.Close()
                                           End If
