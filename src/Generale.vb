@@ -41,6 +41,7 @@ Module Generale
     Public f24_riferimenti_tributo As String
     Public f24_importo_tributo As String
     Public f24_totale As Double
+    Public f24_totale_flusso As Double
     Public f24_totaledebitoerario As String
     Public f24_n_records As Integer
     Public f24_codicefiscale As String
@@ -241,11 +242,12 @@ Module Generale
 
                 End If
 
-                ' Per-condominium counters. f24_progressivo feeds @progressivo, f24_totale is
-                ' reset only here, and f24_n_records starts at 1 to count the header about to be
-                ' written.
+                ' Per-condominium counters. f24_progressivo feeds @progressivo, f24_totale_flusso
+                ' sums the file's payments for its trailer, and f24_n_records starts at 1 to count
+                ' the header about to be written.
                 f24_progressivo = 1
                 f24_totale = 0
+                f24_totale_flusso = 0
                 f24_n_records = 1
 
                 ' On failure the run jumps to fine. The current condominium and all later ones get
@@ -289,6 +291,8 @@ Module Generale
                 f24_n_records = f24_n_records + 1
             End If
             riga_sql = ""
+            ' Each row is its own payment, so its total starts from zero.
+            f24_totale = 0
 
             'contro il fornitoreee se false allora (ADE)
 
@@ -575,6 +579,7 @@ Module Generale
             End If
 
             f24_progressivo = f24_progressivo + 1
+            f24_totale_flusso = f24_totale_flusso + f24_totale
 
 
         End While
@@ -599,7 +604,9 @@ Module Generale
 fine:
         ' After a normal end, the last condominium's readers are still open and are closed here.
         ' mav_reader may be Nothing or already closed when a lookup failed, hence the empty Catch.
-        If st_ElRitF24_reader.HasRows = True Then
+        ' When the first query failed, st_ElRitF24_reader is Nothing or an earlier run's closed
+        ' reader.
+        If st_ElRitF24_reader IsNot Nothing AndAlso Not st_ElRitF24_reader.IsClosed AndAlso st_ElRitF24_reader.HasRows = True Then
             If Not condominio_reader.IsClosed Then
 
                 condominio_reader.Close()
@@ -613,7 +620,7 @@ fine:
             End Try
 
         End If
-        st_ElRitF24_reader.Close()
+        If st_ElRitF24_reader IsNot Nothing Then st_ElRitF24_reader.Close()
         st_ElRitF24_odbcommand.Dispose()
         st_ElRitF24_adapter.Dispose()
 
@@ -876,18 +883,19 @@ fine:
             Case "@denomincazionemittentefisico"
 
             Case "@numerodisposizioni"
-                str_appoggio = "0000001"
+                ' Read while the trailer is built, when f24_progressivo is one past the last payment.
+                str_appoggio = Format(f24_progressivo - 1, "0000000")
 
             Case "@totalef24positivo"
 
-                str_appoggio = Format(f24_totale * 100, "000000000000000") & str_appoggio
+                str_appoggio = Format(f24_totale_flusso * 100, "000000000000000") & str_appoggio
             Case "@numerorecords"
                 ' Read while the trailer is built, so the count includes the header and the
                 ' trailer itself. The increment before crea_record(f24cbicoda) provides this.
                 str_appoggio = Format(f24_n_records, "0000000") & str_appoggio
             Case "@ade_cap"
                 str_appoggio = condominio_reader("cap") & str_appoggio
-                If IsDBNull(str_appoggio) Then
+                If IsDBNull(condominio_reader("cap")) Then
                     str_appoggio = "00000"
                 End If
             Case "@fisica"
@@ -940,7 +948,7 @@ fine:
             Case "@ade_dataversamento"
                 str_appoggio = f24_ade_datapagamento
             Case "@ade_progressivo"
-                str_appoggio = "00000001"
+                str_appoggio = Format(f24_progressivo, "00000000")
             Case "@ade_codicetributo1"
                 str_appoggio = f24ade_codicetributo1
             Case "@ade_rat_reg_provincia1"
@@ -1014,7 +1022,7 @@ fine:
             Case "@ade_inps_tot_deb", "@ade_inps_tot_cred", "@ade_regioni_tot_deb", "@ade_regioni_tot_cred", "@ade_imu_tot_deb", "@ade_imu_tot_cred", "@ade_inail_tot_deb", "@ade_inail_tot_cred", "@ade_enti_tot_deb", "@ade_enti_tot_cred"
                 str_appoggio = "000000000000000"
             Case "@n_records_v"
-                str_appoggio = "000000001"
+                str_appoggio = Format(f24_progressivo - 1, "000000000")
 
         End Select
 

@@ -228,6 +228,7 @@ Public Class F24
                         RectPrint = New System.Drawing.RectangleF(xOffest + 600, yPos, e.MarginBounds.Width, e.MarginBounds.Bottom - yPos)
                         e.Graphics.DrawString(MyRiga.text, MyFont, System.Drawing.Brushes.Black, RectPrint)
                     End Using
+                    MyRiga.font_s.Dispose()
 
                     'FOrmato 
                     If CBI_radio_btn.Checked Then
@@ -250,6 +251,7 @@ Public Class F24
                         LunOffset = e.Graphics.MeasureString("M", MyFont2).Height
                         e.Graphics.DrawString(MyRiga.text, MyFont2, System.Drawing.Brushes.Black, RectPrint)
                     End Using
+                    MyRiga.font_s.Dispose()
                     yPos = yPos + LunOffset + LunOffset
                     RectPrint = New System.Drawing.RectangleF(xOffest, yPos, e.MarginBounds.Width, e.MarginBounds.Bottom - yPos)
                     ' seleziona il font da stampare 
@@ -300,7 +302,7 @@ Public Class F24
                     Case 1
                         xOffest = e.MarginBounds.Left
                         yPos += LunOffset + LunOffset
-                    Case 2, 5, 8, 12, 14, 17
+                    Case 2, 5, 8, 11, 14, 17
                         xOffest = e.MarginBounds.Left + LunColonna
                     Case 20
                         xOffest = e.MarginBounds.Left + LunColonna + LunTotale
@@ -310,7 +312,7 @@ Public Class F24
                         yPos += LunOffset
 
 
-                    Case 3, 6, 9, 15, 18
+                    Case 3, 6, 9, 12, 15, 18
                         xOffest = e.MarginBounds.Left + LunColonna + LunTotale
 
                     Case 4, 7, 10, 13, 16

@@ -12,7 +12,7 @@ Public Class GenerazioneAdeTests
     Public Sub Genera_Files_Agenzia_Entrate_scrive_i_record_A_M_V_Z_per_condominio()
         Condominio("AD1", "80012345678", IBAN)
         Condominio("AD2", "80087654321", "IT02L1234512345123456789012")
-        Stampa(9201, New Object() {"AD1", "1040", 1234.5D, "1038", 10.25D}, New Object() {"AD2", "1040", 200D})
+        Stampa(9201, New Object() {"AD1", "1040", 1234.5D, "1038", 10.25D}, New Object() {"AD2", "1040", 200D}, New Object() {"AD2", "1038", 50D})
         Dim messaggi As New List(Of String)
         Dim cartella = Genera(9201, False, messaggi)
         Assert.Empty(messaggi)
@@ -31,11 +31,17 @@ Public Class GenerazioneAdeTests
         Assert.Equal(IBAN & "000000000124475", r(2).Substring(25, 42))
         Assert.Equal(Today.ToString("dd-MM-yyyy"), r(2).Substring(82, 10))
 
+        ' Two rows: two M/V payments, each with its own number and total; Z counts both.
         r = Records(Path.Combine(cartella, "AD2" & oggi & "0002.txt"))
-        Assert.Equal("AMVZ", String.Concat(r.Select(Function(x) x(0))))
+        Assert.Equal("AMVMVZ", String.Concat(r.Select(Function(x) x(0))))
         Assert.Equal("1040" & "0003" & "2026" & "000000000020000" & "000000000000000" & "    " & "    " & "0000", r(1).Substring(175, 54))
         Assert.Equal("000000000020000", r(1).Substring(427, 15))
         Assert.Equal("IT02L1234512345123456789012000000000020000", r(2).Substring(25, 42))
+        Assert.Equal("00000002", r(3).Substring(17, 8))
+        Assert.Equal("1038" & "0003" & "2026" & "000000000005000", r(3).Substring(175, 27))
+        Assert.Equal("000000000005000", r(3).Substring(427, 15))
+        Assert.Equal("00000002" & "IT02L1234512345123456789012000000000005000", r(4).Substring(17, 50))
+        Assert.Equal("000000002", r(5).Substring(15, 9))
     End Sub
 
     <Fact>

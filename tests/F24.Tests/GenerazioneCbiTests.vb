@@ -13,7 +13,7 @@ Public Class GenerazioneCbiTests
     Public Sub Genera_Files_CBI_scrive_un_file_per_condominio()
         Condominio("CB/1", "80012345678", IBAN)
         Condominio("CB2", "80087654321", "IT02L1234512345123456789012")
-        Stampa(9101, New Object() {"CB/1", "1040", 1234.5D, "1038", 10.25D}, New Object() {"CB2", "1040", 200D})
+        Stampa(9101, New Object() {"CB/1", "1040", 1234.5D, "1038", 10.25D}, New Object() {"CB2", "1040", 200D}, New Object() {"CB2", "1038", 50D})
         Dim messaggi As New List(Of String)
         Dim cartella = Genera(9101, True, messaggi)
 
@@ -33,10 +33,13 @@ Public Class GenerazioneCbiTests
         Assert.Equal("80012345678     ", r(6).Substring(49, 16))
         Assert.Equal("000000000124475" & "0000009", r(8).Substring(67, 22))
 
+        ' Two rows: two payments, each with its own number and total; the trailer counts and sums both.
         r = Records(Path.Combine(cartella, "CB2" & oggi & "0002.txt"))
-        Assert.Equal(8, r.Length)
-        Assert.Equal("0000008", r(7).Substring(82, 7))
-        Assert.Equal("12345" & "12345" & "123456789012" & "L", r(5).Substring(10, 23))
+        Assert.Equal(14, r.Length)
+        Assert.Equal("12345" & "12345" & "123456789012" & "L" & "000000000020000", r(5).Substring(10, 38))
+        Assert.Equal("0000002" & "000000000005000", r(10).Substring(3, 22))
+        Assert.Equal("000000000005000", r(11).Substring(33, 15))
+        Assert.Equal("0000002" & Space(15) & "000000000025000" & "0000014", r(13).Substring(45, 44))
         SuUi(Sub() Assert.Equal("Elaborazione terminata f24 in " & cartella, Maschera().F24StatusLabel1.Text))
     End Sub
 
@@ -70,6 +73,24 @@ Public Class GenerazioneCbiTests
         esito = prova(9114, "CBIB")
         Assert.Equal({"Nella tabella mav del condominio CBIB  l'iban non è di 27 caratteri !"}, esito.Item1)
         Assert.Equal({"CBAA"}, esito.Item2)
+    End Sub
+
+    <Fact>
+    Public Sub Se_st_ElRitF24_non_si_legge_avvisa_e_non_scrive_file()
+        ' The first run of the program, and a run after one that read the table.
+        Global.F24.st_ElRitF24_reader = Nothing
+        For volta = 1 To 2
+            Dim messaggi As New List(Of String)
+            Sql("rename table st_ElRitF24 to st_ElRitF24_altrove")
+            Try
+                Assert.Empty(Directory.GetFiles(Genera(9131, True, messaggi)))
+            Finally
+                Sql("rename table st_ElRitF24_altrove to st_ElRitF24")
+            End Try
+            Assert.StartsWith("Si è verificato un errore accedendo ai dati dell'F24 (st_ElRitF24)", Assert.Single(messaggi))
+            Stampa(9131)
+            Assert.Empty(Directory.GetFiles(Genera(9131, True)))
+        Next
     End Sub
 
     <Fact>

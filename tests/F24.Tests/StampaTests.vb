@@ -40,6 +40,41 @@ Public Class StampaTests
     End Sub
 
     <Fact>
+    Public Sub Ogni_tributo_ha_nome_codice_e_importo_in_tre_colonne_sulla_sua_riga()
+        Condominio("ST1", "80012345678", IBAN)
+        Stampa(9403, New Object() {"ST1", "1040", 10D, "1040", 10D, "1040", 10D, "1040", 10D, "1040", 10D, "1040", 10D})
+        Genera(9403, True)
+        SuUi(Sub()
+                 Dim doc = Maschera().PrintDocument1
+                 Dim prima = doc.PrintController
+                 Dim anteprima As New PreviewPrintController
+                 Try
+                     doc.PrintController = anteprima
+                     doc.Print()
+                 Finally
+                     doc.PrintController = prima
+                 End Try
+                 Dim b = New Bitmap(anteprima.GetPreviewPageInfo()(0).Image)
+                 Dim tinta = (From y In Enumerable.Range(0, b.Height) Select (From x In Enumerable.Range(0, b.Width) Select b.GetPixel(x, y).GetBrightness() < 0.5).ToArray()).ToArray()
+                 ' For each line of text, the blocks of ink that gaps wider than a space part.
+                 Dim blocchi As New List(Of Integer)
+                 Dim riga = 0
+                 While riga < b.Height
+                     Dim colonne(b.Width - 1) As Boolean
+                     While riga < b.Height AndAlso tinta(riga).Contains(True)
+                         For x = 0 To b.Width - 1
+                             colonne(x) = colonne(x) Or tinta(riga)(x)
+                         Next
+                         riga += 1
+                     End While
+                     If colonne.Contains(True) Then blocchi.Add(String.Concat(colonne.Select(Function(c) If(c, "#", " "))).Split({Space(15)}, StringSplitOptions.RemoveEmptyEntries).Count(Function(t) t.Trim() <> ""))
+                     riga += 1
+                 End While
+                 Assert.Equal(6, blocchi.Where(Function(n) n = 3).Count())
+             End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Stampa_distinta_prima_di_generare_avvisa_e_non_apre_la_stampa()
         SuUi(Sub() Global.F24.n_righe = Nothing)
         Dim messaggi As New List(Of String)
