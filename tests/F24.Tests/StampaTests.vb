@@ -17,6 +17,20 @@ Public Class StampaTests
         Return finestre
     End Function
 
+    ''' <summary>Prints the summary through a preview controller and returns its pages as images.</summary>
+    Private Shared Function Anteprima() As Bitmap()
+        Dim doc = Maschera().PrintDocument1
+        Dim prima = doc.PrintController
+        Dim controllo As New PreviewPrintController
+        Try
+            doc.PrintController = controllo
+            doc.Print()
+        Finally
+            doc.PrintController = prima
+        End Try
+        Return controllo.GetPreviewPageInfo().Select(Function(p) New Bitmap(p.Image)).ToArray()
+    End Function
+
     <Fact>
     Public Sub Stampa_distinta_stampa_tutte_le_righe_generate()
         Dim pdf = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
@@ -45,16 +59,7 @@ Public Class StampaTests
         Stampa(9403, New Object() {"ST1", "1040", 10D, "1040", 10D, "1040", 10D, "1040", 10D, "1040", 10D, "1040", 10D})
         Genera(9403, True)
         SuUi(Sub()
-                 Dim doc = Maschera().PrintDocument1
-                 Dim prima = doc.PrintController
-                 Dim anteprima As New PreviewPrintController
-                 Try
-                     doc.PrintController = anteprima
-                     doc.Print()
-                 Finally
-                     doc.PrintController = prima
-                 End Try
-                 Dim b = New Bitmap(anteprima.GetPreviewPageInfo()(0).Image)
+                 Dim b = Anteprima()(0)
                  Dim tinta = (From y In Enumerable.Range(0, b.Height) Select (From x In Enumerable.Range(0, b.Width) Select b.GetPixel(x, y).GetBrightness() < 0.5).ToArray()).ToArray()
                  ' For each line of text, the blocks of ink that gaps wider than a space part.
                  Dim blocchi As New List(Of Integer)
@@ -89,25 +94,16 @@ Public Class StampaTests
         Genera(9402, True)
         SuUi(Sub()
                  Assert.Equal(102, Global.F24.n_righe.Count)
-                 Dim doc = Maschera().PrintDocument1
-                 Dim prima = doc.PrintController
-                 Try
-                     For volta = 1 To 2
-                         Dim anteprima As New PreviewPrintController
-                         doc.PrintController = anteprima
-                         doc.Print()
-                         Assert.Equal(102, Maschera().g_righe_stampate)
-                         Assert.Equal(2, Maschera().g_pagine)
-                         Dim pagine = anteprima.GetPreviewPageInfo().Select(Function(p) New Bitmap(p.Image)).ToArray()
-                         Assert.Equal(2, pagine.Length)
-                         ' The header's two lines, left of the page number, at the top margin (100 dpi): the same on both pages.
-                         Dim intestazione = Function(b As Bitmap) String.Concat(From y In Enumerable.Range(100, 50) From x In Enumerable.Range(100, 550) Select If(b.GetPixel(x, y).GetBrightness() < 0.5, "#", "."))
-                         Assert.Contains("#", intestazione(pagine(0)))
-                         Assert.Equal(intestazione(pagine(0)), intestazione(pagine(1)))
-                     Next
-                 Finally
-                     doc.PrintController = prima
-                 End Try
+                 For volta = 1 To 2
+                     Dim pagine = Anteprima()
+                     Assert.Equal(102, Maschera().g_righe_stampate)
+                     Assert.Equal(2, Maschera().g_pagine)
+                     Assert.Equal(2, pagine.Length)
+                     ' The header's two lines, left of the page number, at the top margin (100 dpi): the same on both pages.
+                     Dim intestazione = Function(b As Bitmap) String.Concat(From y In Enumerable.Range(100, 50) From x In Enumerable.Range(100, 550) Select If(b.GetPixel(x, y).GetBrightness() < 0.5, "#", "."))
+                     Assert.Contains("#", intestazione(pagine(0)))
+                     Assert.Equal(intestazione(pagine(0)), intestazione(pagine(1)))
+                 Next
              End Sub)
     End Sub
 End Class
