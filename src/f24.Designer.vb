@@ -37,7 +37,7 @@ Partial Class F24
         Me.Seleziona_Button = New System.Windows.Forms.Button()
         Me.GroupBox3 = New System.Windows.Forms.GroupBox()
         Me.f24datapagamento = New System.Windows.Forms.TextBox()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.Stampa_Button = New System.Windows.Forms.Button()
         Me.PrintDialog1 = New System.Windows.Forms.PrintDialog()
         Me.PrintDocument1 = New System.Drawing.Printing.PrintDocument()
         Me.PrintPreviewDialog1 = New System.Windows.Forms.PrintPreviewDialog()
@@ -150,7 +150,7 @@ Partial Class F24
         'GroupBox3
         '
         Me.GroupBox3.Controls.Add(Me.f24datapagamento)
-        Me.GroupBox3.Controls.Add(Me.Button1)
+        Me.GroupBox3.Controls.Add(Me.Stampa_Button)
         Me.GroupBox3.Controls.Add(Me.Genera_Button)
         Me.GroupBox3.Location = New System.Drawing.Point(12, 131)
         Me.GroupBox3.Name = "GroupBox3"
@@ -169,14 +169,14 @@ Partial Class F24
         Me.f24datapagamento.Size = New System.Drawing.Size(66, 20)
         Me.f24datapagamento.TabIndex = 5
         '
-        'Button1
+        'Stampa_Button
         '
-        Me.Button1.Location = New System.Drawing.Point(369, 19)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(66, 51)
-        Me.Button1.TabIndex = 4
-        Me.Button1.Text = "Stampa distinta"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.Stampa_Button.Location = New System.Drawing.Point(369, 19)
+        Me.Stampa_Button.Name = "Stampa_Button"
+        Me.Stampa_Button.Size = New System.Drawing.Size(66, 51)
+        Me.Stampa_Button.TabIndex = 4
+        Me.Stampa_Button.Text = "Stampa distinta"
+        Me.Stampa_Button.UseVisualStyleBackColor = True
         '
         'PrintDialog1
         '
@@ -233,7 +233,7 @@ Partial Class F24
     Friend WithEvents Seleziona_Button As System.Windows.Forms.Button
     Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
     Friend WithEvents f24datapagamento As System.Windows.Forms.TextBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Stampa_Button As System.Windows.Forms.Button
     Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
     Friend WithEvents PrintPreviewDialog1 As System.Windows.Forms.PrintPreviewDialog
     Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument

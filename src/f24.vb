@@ -18,7 +18,7 @@ Public Class F24
     Private WithEvents f24_printdocument As Printing.PrintDocument ' gestore di stampa del documento 
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Seleziona_Button.Click
+    Private Sub Seleziona_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Seleziona_Button.Click
         ' Browsing starts from the user profile. If the box already has a path, that path is
         ' preselected.
         Dim DirScelta As New FolderBrowserDialog
@@ -45,7 +45,7 @@ Public Class F24
 
     End Sub
 
-    Private Sub ToolStripStatusLabel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles F24StatusLabel1.Click
+    Private Sub F24StatusLabel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles F24StatusLabel1.Click
 
     End Sub
 
@@ -62,7 +62,7 @@ Public Class F24
 
     End Sub
 
-    Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub F24_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Dim arguments As String() = Environment.GetCommandLineArgs()
         Dim i As Integer = 1
 
@@ -138,7 +138,7 @@ Public Class F24
     End Sub
 
     ' gestore del pulsante di stampa 
-    Private Sub Button1_Click_1(sender As System.Object, e As System.EventArgs) Handles Button1.Click
+    Private Sub Stampa_Button_Click(sender As System.Object, e As System.EventArgs) Handles Stampa_Button.Click
 
         PrintDialog1.Document = PrintDocument1 ' imposta il documento relativo alla finestra di dialogo 
 

@@ -5,7 +5,7 @@ Public Class StampaTests
     ''' <summary>Clicks "Stampa distinta": OK on the print dialog, the preview closed; returns the windows seen.</summary>
     Private Shared Function StampaDistinta(messaggi As List(Of String)) As List(Of String)
         Dim finestre As New List(Of String)
-        messaggi.AddRange(ConRisposte(Sub() Maschera().Button1.PerformClick(),
+        messaggi.AddRange(ConRisposte(Sub() Maschera().Stampa_Button.PerformClick(),
                                       Sub(f)
                                           finestre.Add(f.GetType().Name)
                                           If f.GetType().Name = "DialogForm" Then
