@@ -37,8 +37,6 @@ Public Class F24
         If DirScelta.ShowDialog() = DialogResult.OK Then
             ' Visualizzazione della Directory selezionata
             f24directory.Text = DirScelta.SelectedPath
-            Dim cartellaRadice As System.Environment.SpecialFolder
-            cartellaRadice = DirScelta.RootFolder
 
         End If
 
